@@ -296,14 +296,6 @@ Public Class SolveRia
         AddHandler bw.DoWork, AddressOf bw_DoWork
         AddHandler bw.RunWorkerCompleted, AddressOf bw_RunWorkerCompleted
 
-        If (allowMultiple.Checked = False) Then
-            Dim theMutex As New Threading.Mutex(False, Application.ProductName)
-            If theMutex.WaitOne(0, False) = False Then
-                Application.ExitThread()
-                Exit Sub
-            End If
-        End If
-
         ComboBoxWorlds.SelectedIndex = 0
         FixTLS()
         SetVersionTitle()
@@ -311,6 +303,14 @@ Public Class SolveRia
         INILoad(False)
         GetWorlds()
         INILoad(True)
+
+        If (allowMultiple.Checked = False) Then
+            Dim theMutex As New Threading.Mutex(False, Application.ProductName)
+            If theMutex.WaitOne(0, False) = False Then
+                Application.ExitThread()
+                Exit Sub
+            End If
+        End If
     End Sub
 
     Private Sub FixTLS()
