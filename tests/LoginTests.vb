@@ -8,7 +8,7 @@ Public Class LoginTests
     End Function
 
     Private Shared Sub FakeWorld(exe As String, status As Integer, reply As String)
-        Worlds = "Fake|" & Host() & "/login.php" & If(exe Is Nothing, String.Empty, "|" & exe & "|w")
+        Worlds = "Fake|" & Host() & "/login.php" & If(exe Is Nothing, String.Empty, "|" & exe)
         LoginStatus = status
         LoginReply = reply
     End Sub
@@ -87,7 +87,7 @@ Public Class LoginTests
 
     <Fact>
     Public Sub WebsocketWorldReportsAProxyThatDoesNotRun()
-        FakeWorld("reno32.exe", 200, "worldname=FakeWorld" & vbLf & "serveraddr=127.0.0.1" & vbLf & "loginport=1" & vbLf & "wsurl=nowhere")
+        FakeWorld("reno32.exe|w", 200, "worldname=FakeWorld" & vbLf & "serveraddr=127.0.0.1" & vbLf & "loginport=1" & vbLf & "wsurl=nowhere")
         Dim form = LogInAs(Host())
         form.DontHideProxy.Checked = True
         Dim seen = Boxes(AddressOf form.ButtonLogin.PerformClick)
