@@ -15,6 +15,7 @@ Public Class SolveRia
     Private ReadOnly version As String = "2.5.9"
     Private ReadOnly theINIFile As String = Application.StartupPath & "\aalogin.ini"
     Dim worlds() As String = {}
+    Dim theMutex As Threading.Mutex
     Dim proxies = New Dictionary(Of String, Process)()
     Dim proxyports = New Dictionary(Of String, Integer)()
     Private ReadOnly proxyExe As String = "wstunnel"
@@ -108,7 +109,7 @@ Public Class SolveRia
 
         CheckNewLogin()
 
-        Dim wparams() As String = worlds(ComboBoxWorlds.SelectedIndex).Split("|")
+        Dim wparams() As String = If(ComboBoxWorlds.SelectedIndex <= UBound(worlds), worlds(ComboBoxWorlds.SelectedIndex), String.Empty).Split("|")
         If (wparams.Count < 3) Then
             MsgBox("The server did not give us proper login information.", vbOKOnly Or vbCritical, "Login Server Problem")
             Exit Sub
@@ -188,7 +189,7 @@ Public Class SolveRia
             For i As Integer = 0 To lines.Count - 1
                 If (lines(i).Contains("=")) Then
                     Dim valset As String = String.Empty
-                    Dim halves() As String = lines(i).Split("=")
+                    Dim halves() As String = lines(i).Split("=".ToCharArray(), 2)
                     Select Case halves(0)
                         Case "worldname"
                             worldname = halves(1)
@@ -305,7 +306,7 @@ Public Class SolveRia
         INILoad(True)
 
         If (allowMultiple.Checked = False) Then
-            Dim theMutex As New Threading.Mutex(False, Application.ProductName)
+            theMutex = New Threading.Mutex(False, Application.ProductName)
             If theMutex.WaitOne(0, False) = False Then
                 Application.ExitThread()
                 Exit Sub
@@ -355,7 +356,7 @@ Public Class SolveRia
         End If
         If (useLocalProxy.Checked = True) Then
             MyIni.AddSection("SETTINGS").AddKey("LocalProxy").Value = "True"
-            MyIni.AddSection("SETTINGS").AddKey("LocalProxyPort").Value = Int(localProxyPort.Text)
+            MyIni.AddSection("SETTINGS").AddKey("LocalProxyPort").Value = Int(Val(localProxyPort.Text))
         End If
         MyIni.AddSection("SETTINGS").AddKey("Webhost").Value = webhost.Text
         MyIni.Save(theINIFile)
@@ -521,7 +522,7 @@ Public Class SolveRia
                     print_debug("Added " & ListBoxUN.Items(i) & " " & ListBoxWorld.Items(i) & " Index " & i)
                 End If
             Next
-            For i As Integer = 0 To indexes.Count - 1
+            For i As Integer = indexes.Count - 1 To 0 Step -1
                 ListBoxUN.Items.RemoveAt(indexes(i))
                 ListBoxPW.Items.RemoveAt(indexes(i))
                 ListBoxWorld.Items.RemoveAt(indexes(i))

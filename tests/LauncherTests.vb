@@ -29,6 +29,9 @@ Public Class LauncherTests
         Worlds = reply
         Dim form As SolveRia = Nothing
         Assert.Contains(expected, Boxes(Sub() form = Open(Settings(If(reply Is Nothing, "http://127.0.0.1:" & FreePort(), Host())))))
+        form.ComboLogins.Text = "player"
+        form.TextBoxPW.Text = "secret"
+        Assert.Contains("The server did not give us proper login information.", Boxes(AddressOf form.ButtonLogin.PerformClick))
         form.Close()
     End Sub
 
