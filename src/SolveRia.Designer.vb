@@ -44,7 +44,7 @@ Partial Class SolveRia
         Me.localProxyPort = New System.Windows.Forms.TextBox()
         Me.allowMultiple = New System.Windows.Forms.CheckBox()
         Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.ButtonSave = New System.Windows.Forms.Button()
         Me.webhost = New System.Windows.Forms.TextBox()
         Me.Label4 = New System.Windows.Forms.Label()
         Me.SuspendLayout()
@@ -249,14 +249,14 @@ Partial Class SolveRia
         Me.allowMultiple.Text = "Allow Multiple Launchers"
         Me.allowMultiple.UseVisualStyleBackColor = True
         '
-        'Button1
+        'ButtonSave
         '
-        Me.Button1.Location = New System.Drawing.Point(308, 266)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(115, 23)
-        Me.Button1.TabIndex = 40
-        Me.Button1.Text = "Save Changes"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.ButtonSave.Location = New System.Drawing.Point(308, 266)
+        Me.ButtonSave.Name = "ButtonSave"
+        Me.ButtonSave.Size = New System.Drawing.Size(115, 23)
+        Me.ButtonSave.TabIndex = 40
+        Me.ButtonSave.Text = "Save Changes"
+        Me.ButtonSave.UseVisualStyleBackColor = True
         '
         'webhost
         '
@@ -282,7 +282,7 @@ Partial Class SolveRia
         Me.ClientSize = New System.Drawing.Size(457, 332)
         Me.Controls.Add(Me.Label4)
         Me.Controls.Add(Me.webhost)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.ButtonSave)
         Me.Controls.Add(Me.allowMultiple)
         Me.Controls.Add(Me.localProxyPort)
         Me.Controls.Add(Me.useLocalProxy)
@@ -333,7 +333,7 @@ Partial Class SolveRia
     Friend WithEvents localProxyPort As TextBox
     Friend WithEvents allowMultiple As CheckBox
     Friend WithEvents ToolTip1 As ToolTip
-    Friend WithEvents Button1 As Button
+    Friend WithEvents ButtonSave As Button
     Friend WithEvents webhost As TextBox
     Friend WithEvents Label4 As Label
 End Class

@@ -615,7 +615,7 @@ Public Class SolveRia
         localProxyPort.Enabled = useLocalProxy.Checked
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub ButtonSave_Click(sender As Object, e As EventArgs) Handles ButtonSave.Click
         WriteINI()
     End Sub
 

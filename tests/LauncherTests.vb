@@ -74,7 +74,7 @@ Public Class LauncherTests
         form.CheckBoxMin.Checked = False
         form.CheckBoxForceSB.Checked = True
         form.localProxyPort.Text = "41000"
-        form.Button1.PerformClick()
+        form.ButtonSave.PerformClick()
         Assert.Equal({"[SETTINGS]", "Min=False", "ForceSB=True", "AllowMultiple=True", "LocalProxy=True", "LocalProxyPort=41000", "Webhost=" & Host()}, File.ReadAllLines(IniPath))
         form.localProxyPort.Text = "41001"
         form.Close()
