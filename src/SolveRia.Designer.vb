@@ -317,7 +317,6 @@ Partial Class SolveRia
     Friend WithEvents Label3 As Label
     Friend WithEvents Label2 As Label
     Friend WithEvents Label1 As Label
-    Friend WithEvents ListBoxUsernames As ListBox
     Friend WithEvents ComboLogins As ComboBox
     Friend WithEvents TextBoxPW As TextBox
     Friend WithEvents ButtonDel As Button

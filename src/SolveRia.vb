@@ -16,8 +16,8 @@ Public Class SolveRia
     Private ReadOnly theINIFile As String = Application.StartupPath & "\aalogin.ini"
     Dim worlds() As String = {}
     Dim theMutex As Threading.Mutex
-    Dim proxies = New Dictionary(Of String, Process)()
-    Dim proxyports = New Dictionary(Of String, Integer)()
+    Dim proxies As New Dictionary(Of String, Process)()
+    Dim proxyports As New Dictionary(Of String, Integer)()
     Private ReadOnly proxyExe As String = "wstunnel"
     Private ReadOnly proxyparamfmt As String = "-L {1} {0}"
 
@@ -239,7 +239,7 @@ Public Class SolveRia
                         proxies.Add(proxyHost, Process.Start(proxyStartInfo))
                         proxyports.Add(proxyHost, ProxyPort)
                         ' do a little startup wait:
-                        If (proxies(proxyHost).waitforexit(2000)) Then
+                        If (proxies(proxyHost).WaitForExit(2000)) Then
                             MessageBox.Show("Proxy process unexpectedly terminated on launch", "Proxy")
                             Exit Sub
                         End If
@@ -495,7 +495,7 @@ Public Class SolveRia
                 MsgBox(result, MsgBoxStyle.Exclamation, "DravoVia Login")
             Else
 
-                Dim newworlds() As String = result.Split(New String() {Convert.ToChar(13), Convert.ToChar(10)}, StringSplitOptions.RemoveEmptyEntries)
+                Dim newworlds() As String = result.Split(New String() {vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
 
                 If (newworlds.Count > 0 AndAlso newworlds(0).Contains("|")) Then
                     worlds = newworlds
